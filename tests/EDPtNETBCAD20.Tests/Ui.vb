@@ -1,0 +1,95 @@
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs every test on one UI thread, as the CAD program runs the add-in, and answers each modal
+''' dialog, so that no test hangs on one: Answer handles the next dialog, any other is closed.
+''' </summary>
+Friend Module Ui
+    Private Host As Form
+    Private WithEvents Watch As System.Windows.Forms.Timer
+    Private ReadOnly Handled As New HashSet(Of Form)
+    ''' <summary>The modal dialogs shown, as "title: message".</summary>
+    Public ReadOnly Shown As New List(Of String)
+    Public Answer As Action(Of Form)
+
+    Public Sub Run(ByVal Act As Action)
+        If Host Is Nothing Then
+            Dim Ready As New ManualResetEvent(False)
+            Dim T As New Thread(Sub()
+                                    Host = New Form
+                                    Dim H = Host.Handle
+                                    Watch = New System.Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
+                                    Ready.Set()
+                                    Application.Run()
+                                End Sub)
+            T.SetApartmentState(ApartmentState.STA)
+            T.IsBackground = True
+            T.Start()
+            Ready.WaitOne()
+        End If
+        Shown.Clear()
+        Answer = Nothing
+        Host.Invoke(Act)
+    End Sub
+
+    Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            If f.Modal AndAlso Handled.Add(f) Then
+                Dim Msg = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Shown.Add(f.Text & ": " & If(Msg Is Nothing, "", Msg.GetValue(f)))
+                Dim A = Answer
+                Answer = Nothing
+                If A Is Nothing Then f.Close() Else A(f)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Answers a file dialog with this file name.</summary>
+    Public Function FileName(ByVal Path As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim Lbl = f.Controls.Cast(Of Control).First(Function(c) c.Text = "File name:")
+                   f.Controls.OfType(Of ComboBox).OrderBy(Function(c) Math.Abs(c.Top - Lbl.Top)).First().Text = Path
+                   f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>Answers a colour dialog with this colour.</summary>
+    Public Function PickColor(ByVal C As Color) As Action(Of Form)
+        Return Sub(f)
+                   CType(f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), ColorDialog).Color = C
+                   f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Fills the editor as the CAD program does (Punto, X, Y, Z, Clave, Descripción, Handle) and
+    ''' shows it; the drawing starts empty.
+    ''' </summary>
+    Public Function LoadPoints(ByVal ParamArray Rows()() As Object) As InterfaceImplementation
+        Dim Ed As New InterfaceImplementation
+        Ed.SetLthPt(Rows.Length)
+        For r = 1 To Rows.Length
+            For c = 1 To 7
+                If TypeOf Rows(r - 1)(c - 1) Is String Then Ed.TxtCellEdPt(r, c, Rows(r - 1)(c - 1)) Else Ed.NumCellEdPt(r, c, Rows(r - 1)(c - 1))
+            Next
+        Next
+        Ed.InitPtEd()
+        Ed.SetTopRow()
+        Ed.InitShowEdPt()
+        cadDoc.ModelSpace.Clear()
+        Return Ed
+    End Function
+
+    ''' <summary>Three points of key A, one of key B.</summary>
+    Public Function LoadSample() As InterfaceImplementation
+        Return LoadPoints({"1", 10.0, 20.0, 5.0, "A", "uno", "H1"}, {"2", 11.0, 21.0, 6.0, "B", "dos", "H2"},
+                          {"3", 12.0, 22.0, 7.0, "A", "tres", "H3"}, {"4", 13.0, 23.0, 8.0, "A", "cuatro", "H4"})
+    End Function
+
+    Public Function Drawing() As String()
+        Return cadDoc.ModelSpace.Select(Function(e) e.ToString()).ToArray()
+    End Function
+End Module
