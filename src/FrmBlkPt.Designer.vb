@@ -249,7 +249,6 @@
         Me.CmbSelFile.TabIndex = 84
         Me.CmbSelFile.Text = "Seleccionar archivo..."
         Me.CmbSelFile.UseVisualStyleBackColor = False
-        Me.CmbSelFile.Visible = False
         '
         'CmbSelColor
         '

@@ -125,6 +125,9 @@ Public Class FrmBlkPt
                 datp = gBlkDat(i)
                 clavep = datp.Datp
                 datp.blkName = blkName
+                datp.Layer = gBlkDat(0).Layer
+                datp.LineType = gBlkDat(0).LineType
+                datp.Color = gBlkDat(0).Color
                 datp.bEsc = gBlkDat(0).bEsc
                 datp.EscXYZ(0) = gBlkDat(0).EscXYZ(0)
                 datp.EscXYZ(1) = gBlkDat(0).EscXYZ(1)
@@ -189,7 +192,7 @@ Public Class FrmBlkPt
         On Error GoTo errMsg
 
         gTabpt.ProgressBar1.Value = 0
-        For Each pp In gSelBlkPt
+        For Each pp In nEnt
             gSelBlkPt.Add(pp)
         Next pp
 
@@ -267,6 +270,7 @@ errMsg:
             nEnt.color = blkDat.Color
         End If
         nEnt.Linetype = blkDat.LineType
+        nEnt.Layer = blkDat.Layer
         ' Preserve keeps earlier inserts. Because i only grows across calls, the array ends up
         ' holding every inserted entity.
         ReDim Preserve ssblk(0 To i)
@@ -307,13 +311,13 @@ errMsg:
 
         fn = SelectDwgFile()
         If fn = "" Then Exit Sub
-        BlkData_Renamed.fname = fn
+        gBlkDat(gIndx).fname = fn
         sTemp = Split(fn, "\")
         sLastName = sTemp(UBound(sTemp))
         ' Drops the last four characters (the extension) from the file name. For example,
         ' "...\Arbol.dwg" becomes "Arbol".
-        BlkData_Renamed.blkName = Mid(sLastName, 1, Len(sLastName) - 4)
-        LstBlk.Text = BlkData_Renamed.blkName
+        gBlkDat(gIndx).blkName = Mid(sLastName, 1, Len(sLastName) - 4)
+        LstBlk.Text = gBlkDat(gIndx).blkName
     End Sub
 
     Private Sub FrmBlkPt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load

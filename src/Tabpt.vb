@@ -13,19 +13,31 @@ Public Class Tabpt
         DelLines.Enabled = False
     End Sub
 
+    ''' <summary>
+    ''' A dialog used before keeps the controls of its last use, so a new one is loaded from the new
+    ''' gBlkDat.
+    ''' </summary>
     Private Sub InsBlk_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles InsBlk.Click
-        ShowFrmDatPt(gFrmBlkPt, True)
+        If gFrmBlkPt.Created Then
+            gFrmBlkPt.Dispose()
+            gFrmBlkPt = New FrmBlkPt
+        End If
+        ShowFrmDatPt(gFrmBlkPt)
     End Sub
 
     Private Sub LinPt_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LinPt.Click
-        ShowFrmDatPt(gFrmLinPt, False)
+        If gFrmLinPt.Created Then
+            gFrmLinPt.Dispose()
+            gFrmLinPt = New FrmLinPt
+        End If
+        ShowFrmDatPt(gFrmLinPt)
     End Sub
 
     ''' <summary>
     ''' With two or more rows selected (gbSelPt), gBlkDat gets one entry a selected row, in row
     ''' order, with that row's point; else one entry a key of the grid, listed in LstCve1.
     ''' </summary>
-    Private Sub ShowFrmDatPt(ByVal Frm As Object, ByVal bBlk As Boolean)
+    Private Sub ShowFrmDatPt(ByVal Frm As Object)
         Dim gRow As DataGridViewRow
         Dim sCve As String
         Dim n As Integer
@@ -55,7 +67,6 @@ Public Class Tabpt
             End If
         Next
         gIndx = 0
-        gbFrmBlkPt = bBlk
         Frm.Show(Me)
     End Sub
 

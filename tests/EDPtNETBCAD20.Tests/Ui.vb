@@ -56,6 +56,38 @@ Friend Module Ui
                End Sub
     End Function
 
+    ''' <summary>Types a value into a box and leaves it, as the user does.</summary>
+    Public Sub Enter(ByVal Box As TextBox, ByVal Value As String)
+        Box.Text = Value
+        Raise(Box, "OnLeave")
+    End Sub
+
+    ''' <summary>Raises a control's event, such as OnClick of a picture box.</summary>
+    Public Sub Raise(ByVal C As Control, ByVal OnEvent As String)
+        GetType(Control).GetMethod(OnEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(C, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Moves these keys of a dialog's LstCve1 to LstCve2 with the > button.</summary>
+    Public Sub Choose(ByVal Dlg As Object, ByVal ParamArray Keys() As String)
+        For Each K In Keys
+            Dlg.LstCve1.SetSelected(Dlg.LstCve1.Items.IndexOf(K), True)
+        Next
+        Dlg.CmbL1L2.PerformClick()
+    End Sub
+
+    ''' <summary>What the CAD was sent while Act ran.</summary>
+    Public Function Sent(ByVal Act As Action) As String
+        Dim Out = Console.Out
+        Dim W As New IO.StringWriter
+        Console.SetOut(W)
+        Try
+            Act()
+        Finally
+            Console.SetOut(Out)
+        End Try
+        Return W.ToString()
+    End Function
+
     ''' <summary>Answers a colour dialog with this colour.</summary>
     Public Function PickColor(ByVal C As Color) As Action(Of Form)
         Return Sub(f)
