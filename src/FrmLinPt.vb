@@ -82,7 +82,7 @@ Public Class FrmLinPt
         If LstCve1.Items.Count > 0 Then
             For I = 0 To (LstCve1.Items.Count - 1)
                 LstCve1.SelectedIndex = I
-                LstCve2.Items.Add(LstCve1.Text)
+                LstCve2.Items.Add(LstCve1.Items(I))
             Next
 
             ' The source list is emptied in one step after all keys have been appended to LstCve2.

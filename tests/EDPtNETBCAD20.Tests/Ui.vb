@@ -40,9 +40,14 @@ Friend Module Ui
             If f.Modal AndAlso Handled.Add(f) Then
                 Dim Msg = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Shown.Add(f.Text & ": " & If(Msg Is Nothing, "", Msg.GetValue(f)))
-                Dim A = Answer
+                Dim A = If(Answer, Sub(d) d.Close())
                 Answer = Nothing
-                If A Is Nothing Then f.Close() Else A(f)
+                Try
+                    A(f)
+                Catch ex As Exception
+                    Shown.Add(ex.Message)
+                    f.Close()
+                End Try
             End If
         Next
     End Sub
