@@ -11,10 +11,6 @@ Public Class FrmBlkPtTests
         Return gFrmBlkPt
     End Function
 
-    Private Shared Function Items(ByVal Lst As ListBox) As String()
-        Return Lst.Items.Cast(Of String).ToArray()
-    End Function
-
     <Fact>
     Public Sub KeysMoveBetweenTheListsSelectedOrAll()
         Run(Sub()

@@ -10,10 +10,6 @@ Public Class FrmLinPtTests
         Return gFrmLinPt
     End Function
 
-    Private Shared Function Items(ByVal Lst As ListBox) As String()
-        Return Lst.Items.Cast(Of String).ToArray()
-    End Function
-
     <Fact>
     Public Sub KeysMoveBetweenTheListsEachKeyOnce()
         Run(Sub()

@@ -80,6 +80,10 @@ Friend Module Ui
         Dlg.CmbL1L2.PerformClick()
     End Sub
 
+    Public Function Items(ByVal Lst As ListBox) As String()
+        Return Lst.Items.Cast(Of String).ToArray()
+    End Function
+
     ''' <summary>What the CAD was sent while Act ran.</summary>
     Public Function Sent(ByVal Act As Action) As String
         Dim Out = Console.Out
