@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports BricscadApp
-Imports BricscadDb
 
 ''' <summary>
 ''' State and helpers shared by the grid window and its two dialogs. The grid counts rows and

@@ -133,12 +133,14 @@ Public Class FrmBlkPtTests
                 Ed.SelRowPt("H4", 0)
                 gTabpt.InsBlk.PerformClick()
                 Dim F = gFrmBlkPt
+                F.CboLayer.Items.Add("Arboles")
+                F.CboLayer.SelectedItem = "Arboles"
                 F.CboLineType.SelectedItem = "Continuous"
                 Answer = PickColor(Color.Blue)
                 F.CmbSelColor.PerformClick()
                 F.CmbOK.PerformClick()
-                Assert.Equal({"INSERT (11,21,6) Punto scale=1,1,1 rotation=0 layer=0 color=5 linetype=Continuous",
-                              "INSERT (13,23,8) Punto scale=1,1,1 rotation=0 layer=0 color=5 linetype=Continuous"}, Drawing())
+                Assert.Equal({"INSERT (11,21,6) Punto scale=1,1,1 rotation=0 layer=Arboles color=5 linetype=Continuous",
+                              "INSERT (13,23,8) Punto scale=1,1,1 rotation=0 layer=Arboles color=5 linetype=Continuous"}, Drawing())
             End Sub)
     End Sub
 
