@@ -183,19 +183,6 @@ Public Class FrmBlkPtTests
 
     <Fact>
     Public Sub LayerAndLineTypeButtonsAskTheCadAndReloadTheListsAyudaHelps()
-        Run(Sub()
-                Dim F = OpenOnKeys()
-                Dim Layer As New BricscadDb.AcadLayer("Arboles", 3)
-                cadDoc.Layers.Add(Layer)
-                Try
-                    Assert.Contains("(getlayer)", Sent(Sub() Raise(F.ImgLayerDialog, "OnClick")))
-                    Assert.Contains("Arboles", F.CboLayer.Items.Cast(Of String))
-                Finally
-                    cadDoc.Layers.Remove(Layer)
-                End Try
-                Assert.Contains("(getltype)", Sent(Sub() Raise(F.ImgLtypeDialog, "OnClick")))
-                F.CmbHelp.PerformClick()
-                Assert.StartsWith("Ayuda editor de puntos: ", Shown.Single())
-            End Sub)
+        Run(Sub() CheckCadListButtonsAndHelp(OpenOnKeys()))
     End Sub
 End Class

@@ -136,19 +136,6 @@ Public Class FrmLinPtTests
 
     <Fact>
     Public Sub LayerAndLineTypeButtonsAskTheCadAndReloadTheListsAyudaHelps()
-        Run(Sub()
-                Dim F = OpenOnKeys()
-                Dim LType As New BricscadDb.AcadLineType("Dashed")
-                cadDoc.Linetypes.Add(LType)
-                Try
-                    Assert.Contains("(getltype)", Sent(Sub() Raise(F.ImgLtypeDialog, "OnClick")))
-                    Assert.Contains("Dashed", F.CboLineType.Items.Cast(Of String))
-                Finally
-                    cadDoc.Linetypes.Remove(LType)
-                End Try
-                Assert.Contains("(getlayer)", Sent(Sub() Raise(F.ImgLayerDialog, "OnClick")))
-                F.CmbHelp.PerformClick()
-                Assert.StartsWith("Ayuda editor de puntos: ", Shown.Single())
-            End Sub)
+        Run(Sub() CheckCadListButtonsAndHelp(OpenOnKeys()))
     End Sub
 End Class

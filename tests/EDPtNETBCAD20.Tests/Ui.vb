@@ -97,6 +97,28 @@ Friend Module Ui
         Return W.ToString()
     End Function
 
+    ''' <summary>
+    ''' A dialog's layer and line-type buttons ask the CAD and reload their lists from the drawing;
+    ''' Ayuda shows the help.
+    ''' </summary>
+    Public Sub CheckCadListButtonsAndHelp(ByVal Dlg As Object)
+        Dim Layer As New BricscadDb.AcadLayer("Arboles", 3)
+        Dim LType As New BricscadDb.AcadLineType("Dashed")
+        cadDoc.Layers.Add(Layer)
+        cadDoc.Linetypes.Add(LType)
+        Try
+            Assert.Contains("(getlayer)", Sent(Sub() Raise(Dlg.ImgLayerDialog, "OnClick")))
+            Assert.Contains("(getltype)", Sent(Sub() Raise(Dlg.ImgLtypeDialog, "OnClick")))
+            Assert.True(Dlg.CboLayer.Items.Contains("Arboles"))
+            Assert.True(Dlg.CboLineType.Items.Contains("Dashed"))
+        Finally
+            cadDoc.Layers.Remove(Layer)
+            cadDoc.Linetypes.Remove(LType)
+        End Try
+        Dlg.CmbHelp.PerformClick()
+        Assert.StartsWith("Ayuda editor de puntos: ", Shown.Single())
+    End Sub
+
     ''' <summary>Answers a colour dialog with this colour.</summary>
     Public Function PickColor(ByVal C As Color) As Action(Of Form)
         Return Sub(f)
