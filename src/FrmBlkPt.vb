@@ -380,14 +380,24 @@ errMsg:
             picBoxDWG.Visible = False
         End If
         If BlkData_Renamed.bEsc Then
-            ' Setting Checked in code does not raise the Click handlers, so text box enabling and
-            ' gBlkDat(gIndx).bEsc are not changed here.
+            ' Setting Checked in code does not raise the Click handlers, so gBlkDat(gIndx).bEsc is
+            ' not changed here; the size fields of the shown mode are made editable as they do.
             OptEsc.Checked = True
+            TxbHeight.Enabled = False
+            TxbWide.Enabled = False
+            TxbEscX.Enabled = True
+            TxbEscY.Enabled = True
+            TxbEscZ.Enabled = True
             TxbEscX.Text = CStr(BlkData_Renamed.EscXYZ(0))
             TxbEscY.Text = CStr(BlkData_Renamed.EscXYZ(1))
             TxbEscZ.Text = CStr(BlkData_Renamed.EscXYZ(2))
         Else
             OptUnits.Checked = True
+            TxbHeight.Enabled = True
+            TxbWide.Enabled = True
+            TxbEscX.Enabled = False
+            TxbEscY.Enabled = False
+            TxbEscZ.Enabled = False
             TxbWide.Text = CStr(BlkData_Renamed.Width)
             TxbHeight.Text = CStr(BlkData_Renamed.Height)
         End If

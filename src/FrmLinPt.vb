@@ -121,7 +121,7 @@ Public Class FrmLinPt
         Dim Pc() As Double
         Dim BlkD As New BlkData
         Dim Indx, Ipt, jtmp, NumPt, icurpt As Integer
-        Dim sslin() As Object
+        Dim sslin() As Object = {}
         Dim NomCve As String
         ' Any failure jumps to ErrHand, which reports it and leaves the form open; entities drawn
         ' before the failure stay in the drawing but are not put into the selection set.
