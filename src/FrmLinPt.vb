@@ -284,11 +284,11 @@ ErrHand:
         Dim idpolylin, id3dpoly, objret As Object
 
         If BlkD.objlin = 1 Then
-            id3dpoly = cadApp.ActiveDocument.ModelSpace.AddLightWeightPolyline(Vtx)
-            objret = id3dpoly
-        Else
-            idpolylin = cadApp.ActiveDocument.ModelSpace.Add3DPoly(Vtx)
+            idpolylin = cadApp.ActiveDocument.ModelSpace.AddLightWeightPolyline(Vtx)
             objret = idpolylin
+        Else
+            id3dpoly = cadApp.ActiveDocument.ModelSpace.Add3DPoly(Vtx)
+            objret = id3dpoly
         End If
         With objret
             .Layer = BlkD.Layer
@@ -296,13 +296,12 @@ ErrHand:
             .Linetype = BlkD.LineType
         End With
 
-        ' id3dpoly holds the lightweight polyline and idpolylin the 3D one, so Closed is set on
-        ' whichever was just created.
+        ' Closed is set on whichever polyline was just created.
         If BlkD.bClosePol Then
             If BlkD.objlin = 1 Then
-                id3dpoly.Closed = True
-            Else
                 idpolylin.Closed = True
+            Else
+                id3dpoly.Closed = True
             End If
         End If
 
