@@ -203,7 +203,7 @@ Public Class FrmBlkPt
         Me.Visible = False
         Exit Sub
 errMsg:
-        MsgBox("Error insertando símbolos en puntos(" & CStr(op) & ") :" & Err.Description, MsgBoxStyle.OkOnly, "Editor de puntos")
+        MsgBox("Error insertando símbolos en puntos(" & op & ") :" & Err.Description, MsgBoxStyle.OkOnly, "Editor de puntos")
         Err.Clear()
     End Sub
     ''' <summary>

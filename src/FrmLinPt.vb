@@ -384,7 +384,6 @@ ErrHand:
             InitDatPtFrm()
         End If
         gbFrmBlkPt = False
-        Dim xtmp As Integer = gFrmBlkPt.LstCve1.Items.Count
 
         Exit Sub
 
