@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 11 to 16: "Insertar símbolo en puntos" as the grid window opens it, read through the drawing
+''' "Insertar símbolo en puntos" as the grid window opens it, read through the drawing
 ''' of the CAD stand-in. The sample has key A at points 1, 3 and 4 and key B at point 2; the symbol
 ''' library holds "Punto", which the dialog gives the first key when it loads.
 ''' </summary>

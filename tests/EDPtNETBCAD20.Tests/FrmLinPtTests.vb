@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 11 and 17 to 20: "Unir puntos con líneas" as the grid window opens it, read through the
+''' "Unir puntos con líneas" as the grid window opens it, read through the
 ''' drawing of the CAD stand-in. The sample has key A at points 1, 3 and 4 and key B at point 2.
 ''' </summary>
 Public Class FrmLinPtTests

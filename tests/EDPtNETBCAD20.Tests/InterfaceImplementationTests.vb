@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1 to 10: the calls of the CAD program's scripts, and the grid window's two dialog buttons.
+''' The calls of the CAD program's scripts, and the grid window's two dialog buttons.
 ''' </summary>
 Public Class InterfaceImplementationTests
 
